@@ -336,11 +336,11 @@ Public Class Tabs
             Select Case Face
                 Case MyFace.opera
                     CssClass = "ajax__tab_opera-theme"
-                Case MyFace.yuiii
+                Case MyFace.YUI
                     CssClass = "ajax__tab_yuitabview-theme"
                 Case MyFace.xp
                     CssClass = "ajax__tab_xp-theme"
-                Case MyFace.technorati
+                Case MyFace.Tech
                     CssClass = "ajax__tab_technorati-theme"
                 Case MyFace.msn
                     CssClass = "ajax__tab_msngallery-theme"
@@ -609,7 +609,7 @@ Public Class UploadButton
 
             Select Case (UploadType)
 
-                Case UploadValidate.allow_all
+                Case UploadValidate.None
                     If MinSize > 0 AndAlso intSize < MinSize Then
                         MessageLabel.Text = String.Format("Minimum Size Exceeded.<br />File size is {0} bytes, but the smallest file allowed is " & MinSize, intSize)
                     ElseIf MaxSize <> 0 AndAlso intSize > MaxSize Then
@@ -636,7 +636,7 @@ Public Class UploadButton
                         fileUpload.PostedFile.SaveAs(path & strFilename)
                         MessageLabel.Text = SuccessMessage
                     End If
-                Case UploadValidate.imageo
+                Case UploadValidate.Image
                     If (Not strContentType.Equals("image/gif")) AndAlso (Not strContentType.Equals("image/jpeg")) AndAlso (Not strContentType.Equals("image/jpg")) AndAlso (Not strContentType.Equals("image/pjpeg")) Then
                         MessageLabel.Text = String.Format("File type is {0}, but only GIF or JPEG files are acceptable.", fileUpload.PostedFile.ContentType)
                     ElseIf MinSize > 0 AndAlso intSize < MinSize Then
@@ -665,7 +665,7 @@ Public Class UploadButton
                         MessageLabel.Text = SuccessMessage
 
                     End If
-                Case UploadValidate.office
+                Case UploadValidate.Document
                     If (Not strContentType.Equals("application/msword")) AndAlso (Not strContentType.Equals("application/pdf")) AndAlso (Not strContentType.Equals("application/rtf")) AndAlso (Not strContentType.Equals("application/doc")) AndAlso (Not strContentType.Equals("application/vnd.ms-excel")) AndAlso (Not strContentType.Equals("text/plain")) Then
                         MessageLabel.Text = String.Format("File type is {0}, but only Word, PDF, RTF, Text and Excel files are acceptable.", fileUpload.PostedFile.ContentType)
                     ElseIf MinSize > 0 AndAlso intSize < MinSize Then
