@@ -13,7 +13,7 @@ install() {
 }
 
 build() {
-  dotnet build "$site/Example.vbproj" -v q -nologo || exit 1
+  for p in "$site/Example.vbproj" "$top/stubs/Whois/Whois.vbproj"; do dotnet build "$p" -v q -nologo || exit 1; done
 }
 
 start() {
@@ -41,6 +41,10 @@ http {
   }
 }
 CONF
+  dotnet "$top/stubs/Whois/bin/Debug/net10.0/Whois.dll" 8089 > "$run/whois.log" 2>&1 &
+  echo $! > "$run/whois.pid.bg"
+  /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox "$run/mail" > "$run/smtp.log" 2>&1 &
+  echo $! > "$run/smtp.pid.bg"
   fastcgi-mono-server4 /applications=/:"$site"/ /socket=tcp:127.0.0.1:9000 > "$run/mono.log" 2>&1 &
   echo $! > "$run/mono.pid"
   nginx -c "$run/nginx.conf" > "$run/nginx.log" 2>&1 &

@@ -31,6 +31,13 @@
     <ALSATRO:UploadButton ID="UploadSized" runat="server" Text="Upload 10 to 1000 bytes" MinSize="10" MaxSize="1000" SuccessMessage="Small file saved." />
     <br /><asp:Label ID="UploadMessage" runat="server" />
 
+    <h2>WhoIs</h2>
+    <ALSATRO:WhoIs ID="Whois" runat="server" />
+
+    <h2>PopupContactUs</h2>
+    <ALSATRO:PopupContactUs ID="Contact" runat="server" MailTo="webmaster@alsatro.example" EmailSubject="Contact from the ALSATRO example"
+        HeaderText="Write to us" SuccessMessage="Thank you, your message was sent." ErrorMessage="Your message could not be sent." />
+
     <h2>Tabs</h2>
     <ALSATRO:Tabs ID="ThemedTabs" runat="server" Face="YUI">
         <ajaxToolkit:TabPanel ID="FirstTab" runat="server" HeaderText="First"><ContentTemplate>Content of the first tab.</ContentTemplate></ajaxToolkit:TabPanel>

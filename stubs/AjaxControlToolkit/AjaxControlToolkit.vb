@@ -24,6 +24,11 @@ Public MustInherit Class ExtenderControlBase
         Dim found = NamingContainer.FindControl(id)
         Return If(found Is Nothing, "", found.ClientID)
     End Function
+
+    ''' <summary>Writes script that runs once the page has loaded, so it finds elements rendered after it.</summary>
+    Protected Sub WriteOnLoadScript(writer As HtmlTextWriter, script As String)
+        writer.Write("<script type=""text/javascript"">window.addEventListener('load',function(){" & script & "});</script>")
+    End Sub
 End Class
 
 ''' <summary>A range input beside the text box; moving it writes the value and fires the box's change.</summary>
@@ -78,13 +83,13 @@ Public Class ModalPopupExtender
     Public Property DropShadow As Boolean
 
     Protected Overrides Sub Render(writer As HtmlTextWriter)
-        writer.Write(String.Format("<script type=""text/javascript"">(function(){{" &
+        WriteOnLoadScript(writer, String.Format(
             "var t=document.getElementById('{0}'),p=document.getElementById('{1}'),c=document.getElementById('{2}'),b=document.createElement('div');" &
             "b.className='{3}';b.style.cssText='display:none;position:fixed;left:0;top:0;width:100%;height:100%;z-index:10000';document.body.appendChild(b);" &
             "p.style.position='fixed';p.style.left='50%';p.style.top='50%';p.style.transform='translate(-50%,-50%)';p.style.zIndex=10001;" &
             "function show(v,e){{e.preventDefault();b.style.display=p.style.display=v;}}" &
-            "t.addEventListener('click',function(e){{show('block',e);}});if(c)c.addEventListener('click',function(e){{show('none',e);}});" &
-            "}})();</script>", Target().ClientID, ClientIdOf(PopupControlID), ClientIdOf(CancelControlID), BackgroundCssClass))
+            "t.addEventListener('click',function(e){{show('block',e);}});if(c)c.addEventListener('click',function(e){{show('none',e);}});",
+            Target().ClientID, ClientIdOf(PopupControlID), ClientIdOf(CancelControlID), BackgroundCssClass))
     End Sub
 End Class
 
@@ -96,12 +101,12 @@ Public Class ValidatorCalloutExtender
 
     Protected Overrides Sub Render(writer As HtmlTextWriter)
         Dim validator = DirectCast(Target(), BaseValidator)
-        writer.Write(String.Format("<script type=""text/javascript"">(function(){{" &
+        WriteOnLoadScript(writer, String.Format(
             "var v=document.getElementById('{0}'),c=document.getElementById('{1}'),d=document.createElement('div');" &
             "d.innerHTML='{2}';d.style.cssText='display:none;position:absolute;background:#ffffe0;border:1px solid red;padding:3px;z-index:10002';" &
             "c.parentNode.insertBefore(d,c.nextSibling);" &
-            "setInterval(function(){{var bad=v.isvalid===undefined?{3}:!v.isvalid;d.style.display=bad?'block':'none';" &
-            "c.className=c.className.replace(/ ?{4}/g,'')+(bad?' {4}':'');}},200);}})();</script>",
+            "setInterval(function(){{var bad=v&&v._isvalid!==undefined?!v._isvalid:{3};d.style.display=bad?'block':'none';" &
+            "c.className=c.className.replace(/ ?{4}/g,'')+(bad?' {4}':'');}},200);",
             validator.ClientID, ClientIdOf(validator.ControlToValidate), HttpUtility.JavaScriptStringEncode(validator.ErrorMessage),
             If(validator.IsValid, "false", "true"), HighlightCssClass))
     End Sub
