@@ -18,6 +18,7 @@ build() {
 
 start() {
   rm -rf "$run"; mkdir -p "$run"
+  cp "$site/App_Data/users.seed.txt" "$site/App_Data/users.txt"
   cat > "$run/nginx.conf" <<CONF
 daemon off;
 pid $run/nginx.pid;

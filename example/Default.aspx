@@ -7,6 +7,8 @@
 </head>
 <body>
 <form id="form1" runat="server">
+    <ALSATRO:PopupLogin ID="SignInPopup" runat="server" LoginText="Login" CloseText="Close" WelcomeMsg="Welcome back, {0}!" />
+
     <h2>MoodSelect</h2>
     <ALSATRO:MoodSelect ID="Mood" runat="server" DefaultMessage="No mood chosen yet" />
     <asp:Label ID="MoodLabel" runat="server" />
