@@ -13,7 +13,7 @@ install() {
 }
 
 build() {
-  for p in "$site/Example.vbproj" "$top/stubs/Whois/Whois.vbproj"; do dotnet build "$p" -v q -nologo || exit 1; done
+  for p in "$site/Example.vbproj" "$top/stubs/Whois/Whois.vbproj" "$top/stubs/SqlServer/SqlServer.vbproj"; do dotnet build "$p" -v q -nologo || exit 1; done
 }
 
 start() {
@@ -42,6 +42,8 @@ http {
   }
 }
 CONF
+  dotnet "$top/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" "$site/App_Data/seed.sql" 1433 > "$run/sqlserver.log" 2>&1 &
+  echo $! > "$run/sqlserver.pid.bg"
   dotnet "$top/stubs/Whois/bin/Debug/net10.0/Whois.dll" 8089 > "$run/whois.log" 2>&1 &
   echo $! > "$run/whois.pid.bg"
   /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox "$run/mail" > "$run/smtp.log" 2>&1 &

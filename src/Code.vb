@@ -468,6 +468,7 @@ Public Class TreeViewDataBound
         Dim nodeP As TreeNode
         Dim nodeC As TreeNode
 
+        Me.Nodes.Clear()
         For Each drProcedures In ds.Tables("dtPrimary").Rows
 
             ' Create Parent Node
