@@ -61,7 +61,7 @@ Public Class Reply
     Public Sub Done(type As Byte, status As UShort, count As Long)
         w.Write(type)
         w.Write(status)
-        w.Write(CUShort(If(type = &HFE, &HE0, &HC1)))
+        w.Write(CUShort(If(type = &HFE, &HE0, If(status = &H11, &HC1, &HC5))))
         w.Write(count)
     End Sub
 
