@@ -84,12 +84,12 @@ Public Class ModalPopupExtender
 
     Protected Overrides Sub Render(writer As HtmlTextWriter)
         WriteOnLoadScript(writer, String.Format(
-            "var t=document.getElementById('{0}'),p=document.getElementById('{1}'),c=document.getElementById('{2}'),b=document.createElement('div');" &
+            "var t=document.getElementById('{0}')||document.querySelector('[href*=""\'{4}$""]'),p=document.getElementById('{1}'),c=document.getElementById('{2}'),b=document.createElement('div');" &
             "b.className='{3}';b.style.cssText='display:none;position:fixed;left:0;top:0;width:100%;height:100%;z-index:10000';document.body.appendChild(b);" &
             "p.style.position='fixed';p.style.left='50%';p.style.top='50%';p.style.transform='translate(-50%,-50%)';p.style.zIndex=10001;" &
             "function show(v,e){{e.preventDefault();b.style.display=p.style.display=v;}}" &
             "t.addEventListener('click',function(e){{show('block',e);}});if(c)c.addEventListener('click',function(e){{show('none',e);}});",
-            Target().ClientID, ClientIdOf(PopupControlID), ClientIdOf(CancelControlID), BackgroundCssClass))
+            Target().ClientID, ClientIdOf(PopupControlID), ClientIdOf(CancelControlID), BackgroundCssClass, Target().UniqueID))
     End Sub
 End Class
 
@@ -103,10 +103,11 @@ Public Class ValidatorCalloutExtender
         Dim validator = DirectCast(Target(), BaseValidator)
         WriteOnLoadScript(writer, String.Format(
             "var v=document.getElementById('{0}'),c=document.getElementById('{1}'),d=document.createElement('div');" &
-            "d.innerHTML='{2}';d.style.cssText='display:none;position:absolute;background:#ffffe0;border:1px solid red;padding:3px;z-index:10002';" &
+            "d.innerHTML='{2}';d.style.cssText='display:none;position:absolute;background:#ffffe0;border:1px solid red;padding:3px;z-index:10002;white-space:nowrap';" &
             "c.parentNode.insertBefore(d,c.nextSibling);" &
-            "setInterval(function(){{var bad=v&&v._isvalid!==undefined?!v._isvalid:{3};d.style.display=bad?'block':'none';" &
-            "c.className=c.className.replace(/ ?{4}/g,'')+(bad?' {4}':'');}},200);",
+            "c.addEventListener('input',function(){{if(v&&v._isvalid===false)v._isvalid=v.evaluationfunction(v);}});" &
+            "setInterval(function(){{var bad=v&&v._isvalid!==undefined?!v._isvalid:{3};d.style.display=bad?'inline-block':'none';" &
+            "if(bad!==d.on){{d.on=bad;c.classList.toggle('{4}',bad);}}}},200);",
             validator.ClientID, ClientIdOf(validator.ControlToValidate), HttpUtility.JavaScriptStringEncode(validator.ErrorMessage),
             If(validator.IsValid, "false", "true"), HighlightCssClass))
     End Sub
