@@ -71,7 +71,7 @@ case "${1:-}" in
     dotnet test "$top/tests/ALSATRO.Tests/ALSATRO.Tests.vbproj" --nologo
     rc=$?; stop; exit $rc ;;
   start)
-    build; start
+    install; build; start
     echo "ALSATRO example site: http://127.0.0.1:8080/  (Ctrl-C stops it)"
     trap 'stop; exit 0' INT TERM; wait ;;
   *) echo "usage: bash run.sh test|start"; exit 2 ;;
