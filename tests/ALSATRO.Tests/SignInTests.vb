@@ -48,7 +48,7 @@ Public Class SignInTests
         Dim html = b.Open("Default.aspx")
         Assert.Contains(">Login</a>", html)
         Assert.Contains("<div id=""Panel2"" style=""display:none;"">", html)
-        Assert.Contains("document.getElementById('LoginStatus2'),p=document.getElementById('Panel2'),c=document.getElementById('CancelButton')", html)
+        Assert.Contains("document.getElementById('LoginStatus2')||document.querySelector('[href*=""\'LoginStatus2$""]'),p=document.getElementById('Panel2'),c=document.getElementById('CancelButton')", html)
         Assert.DoesNotContain("value=""zed""", b.Post({"Login1$UserName", "zed", "__EVENTTARGET", "btnCancel"}))
         Assert.Contains("name=""Login1$UserName""", b.Html)
         b.Post({"Login1$UserName", "alice", "Login1$Password", "Alice#2026", "Login1$LoginButton", "Log In"})
