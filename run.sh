@@ -49,7 +49,7 @@ CONF
   /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox "$run/mail" > "$run/smtp.log" 2>&1 &
   echo $! > "$run/smtp.pid.bg"
   fastcgi-mono-server4 /applications=/:"$site"/ /socket=tcp:127.0.0.1:9000 > "$run/mono.log" 2>&1 &
-  echo $! > "$run/mono.pid"
+  echo $! > "$run/mono.pid.bg"
   nginx -c "$run/nginx.conf" > "$run/nginx.log" 2>&1 &
   echo $! > "$run/nginx.pid.bg"
   for i in $(seq 1 120); do
@@ -60,7 +60,7 @@ CONF
 }
 
 stop() {
-  for f in "$run"/*.pid.bg "$run"/mono.pid; do [ -f "$f" ] && kill "$(cat "$f")" 2>/dev/null; done
+  for f in "$run"/*.pid.bg; do [ -f "$f" ] && kill "$(cat "$f")" 2>/dev/null; done
   pkill -f "mono-server4.exe /applications=/:$site/" 2>/dev/null
   return 0
 }
