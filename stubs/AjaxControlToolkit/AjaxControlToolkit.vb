@@ -7,7 +7,6 @@ Imports System.Web.UI.WebControls
 
 Public Enum SliderOrientation
     Horizontal
-    Vertical
 End Enum
 
 ''' <summary>Extends the control named by TargetControlID, looked up in the same naming container.</summary>
