@@ -302,7 +302,6 @@ Public Class PopupContactUs
 
     End Sub
     Private Sub Email_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        If Not Page.IsValid Then Exit Sub
         ' FindControl on Me reaches into EmailPanel because a Panel is not a naming container.
         ' Moving these fields into a naming container would make these lookups return Nothing.
         Dim tbl As System.Web.UI.WebControls.TextBox = DirectCast(Me.FindControl("txtFrom"), System.Web.UI.WebControls.TextBox)

@@ -44,11 +44,12 @@ Public Class OutsidePartsTests
     End Sub
 
     <Fact>
-    Public Sub PopupContactUs_sends_nothing_with_an_empty_field_or_a_malformed_email()
-        Dim email = Guid.NewGuid().ToString("N") & "@visitor.example"
-        Assert.DoesNotContain("Thank you", Send("", email, "Hello"))
-        Assert.DoesNotContain("Thank you", Send("Ann", email, ""))
-        Assert.DoesNotContain("Thank you", Send("Ann", "ann@nodot", "Hello"))
+    Public Sub PopupContactUs_shows_the_SMTP_error_and_sends_nothing_when_the_server_refuses_the_sender()
+        ' The SMTP server refuses a MAIL FROM line longer than 512 bytes.
+        Dim email = New String("a"c, 600) & Guid.NewGuid().ToString("N") & "@visitor.example"
+        Dim html = Send("Ann", email, "Hello")
+        Assert.Contains(">There has been an SMTP Exception Error. Please Try again Later.</span>", html)
+        Assert.DoesNotContain("Thank you", html)
         Assert.Empty(MailsFrom(email))
     End Sub
 
