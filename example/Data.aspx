@@ -10,8 +10,8 @@
     </asp:SqlDataSource>
 
     <h2>Grid</h2>
-    <ALSATRO:Grid ID="PeopleGrid" runat="server" DataSourceID="PeopleSource" DataKeyNames="Id" AutoGenerateColumns="false"
-        ConfirmDeleteText="Delete this person?" MouseHoverRowHighlightEnabled="true" RowHighlightColor="LightBlue">
+    <ALSATRO:Grid ID="PeopleGrid" runat="server" DataSourceID="PeopleSource" DataKeyNames="Id" AutoGenerateColumns="false" PageSize="8"
+        ConfirmDeleteText="Delete this person's row?" MouseHoverRowHighlightEnabled="true" RowHighlightColor="LightBlue">
         <Columns>
             <asp:CommandField ShowDeleteButton="true" />
             <asp:BoundField DataField="Id" HeaderText="Id" SortExpression="Id" />
@@ -22,7 +22,7 @@
 
     <h2>SliderPager</h2>
     <ALSATRO:SliderPager ID="PeopleSlider" runat="server" DataSourceID="PeopleSource" DataKeyNames="Id" AutoGenerateColumns="false"
-        PageSize="5" ConfirmDeleteText="Delete this person?" MouseHoverRowHighlightEnabled="true">
+        PageSize="4" ConfirmDeleteText="Delete this person's row?" MouseHoverRowHighlightEnabled="true">
         <Columns>
             <asp:CommandField ShowDeleteButton="true" />
             <asp:BoundField DataField="Name" HeaderText="Name" SortExpression="Name" />

@@ -101,7 +101,7 @@ Public Class SliderPager
         If Not String.IsNullOrEmpty(ConfirmDeleteText) Then
             Dim DeleteButton As LinkButton = FindDeleteButton(e.Row)
             If DeleteButton IsNot Nothing Then
-                DeleteButton.OnClientClick = String.Format("return confirm('{0}');", ConfirmDeleteText)
+                DeleteButton.OnClientClick = String.Format("return confirm('{0}');", HttpUtility.JavaScriptStringEncode(ConfirmDeleteText))
             End If
         End If
 
@@ -250,6 +250,7 @@ Public Class SliderPager
                 ddlList.Items.Add(item)
             Next
         End If
+        If ddlSize.Items.FindByValue(Me.PageSize.ToString()) Is Nothing Then ddlSize.Items.Add(Me.PageSize.ToString())
         ddlSize.SelectedValue = Me.PageSize.ToString()
 
 
@@ -640,6 +641,8 @@ Public Class UploadButton
                 Case UploadValidate.Image
                     If (Not strContentType.Equals("image/gif")) AndAlso (Not strContentType.Equals("image/jpeg")) AndAlso (Not strContentType.Equals("image/jpg")) AndAlso (Not strContentType.Equals("image/pjpeg")) Then
                         MessageLabel.Text = String.Format("File type is {0}, but only GIF or JPEG files are acceptable.", fileUpload.PostedFile.ContentType)
+                    ElseIf Not Regex.IsMatch(fileUpload.PostedFile.FileName, "\.(gif|jpe?g)$", RegexOptions.IgnoreCase) Then
+                        MessageLabel.Text = String.Format("File name is {0}, but only GIF or JPEG files are acceptable.", HttpUtility.HtmlEncode(fileUpload.PostedFile.FileName))
                     ElseIf MinSize > 0 AndAlso intSize < MinSize Then
                         MessageLabel.Text = String.Format("Minimum Size Exceeded.<br />File size is {0} bytes, but the smallest file allowed is " & MinSize, intSize)
                     ElseIf MaxSize <> 0 AndAlso intSize > MaxSize Then
@@ -669,6 +672,8 @@ Public Class UploadButton
                 Case UploadValidate.Document
                     If (Not strContentType.Equals("application/msword")) AndAlso (Not strContentType.Equals("application/pdf")) AndAlso (Not strContentType.Equals("application/rtf")) AndAlso (Not strContentType.Equals("application/doc")) AndAlso (Not strContentType.Equals("application/vnd.ms-excel")) AndAlso (Not strContentType.Equals("text/plain")) Then
                         MessageLabel.Text = String.Format("File type is {0}, but only Word, PDF, RTF, Text and Excel files are acceptable.", fileUpload.PostedFile.ContentType)
+                    ElseIf Not Regex.IsMatch(fileUpload.PostedFile.FileName, "\.(doc|pdf|rtf|txt|xls|csv)$", RegexOptions.IgnoreCase) Then
+                        MessageLabel.Text = String.Format("File name is {0}, but only Word, PDF, RTF, Text and Excel files are acceptable.", HttpUtility.HtmlEncode(fileUpload.PostedFile.FileName))
                     ElseIf MinSize > 0 AndAlso intSize < MinSize Then
                         MessageLabel.Text = String.Format("Minimum Size Exceeded.<br />File size is {0} bytes, but the smallest file allowed is " & MinSize, intSize)
                     ElseIf MaxSize <> 0 AndAlso intSize > MaxSize Then
@@ -741,7 +746,7 @@ Public Class WhoIs
         Dim lblResults As Label = CType(Me.FindControl("lblResults"), Label)
 
         Try
-            Dim strTargetPage As String = "http://www.directnic.com/whois/index.php?query=" & txtSearch.Text
+            Dim strTargetPage As String = "http://www.directnic.com/whois/index.php?query=" & Uri.EscapeDataString(txtSearch.Text)
             Dim wcWhois As WebClient = New WebClient()
             Dim arrWhoisInfo As Byte() = wcWhois.DownloadData(strTargetPage)
             strWhois = System.Text.Encoding.Default.GetString(arrWhoisInfo)

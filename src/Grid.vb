@@ -38,9 +38,9 @@ Public Class Grid
             Dim deleteButton As LinkButton = FindDeleteButton(e.Row)
 
             If deleteButton IsNot Nothing Then
-                ' The text is placed inside a single-quoted script string, and returning false
+                ' The text is escaped into a single-quoted script string, and returning false
                 ' from confirm cancels the postback.
-                deleteButton.OnClientClick = String.Format("return confirm('{0}');", ConfirmDeleteText)
+                deleteButton.OnClientClick = String.Format("return confirm('{0}');", HttpUtility.JavaScriptStringEncode(ConfirmDeleteText))
             End If
 
         End If
@@ -142,8 +142,7 @@ Public Class Grid
         Dim myDropDownListPageSize As New DropDownList
         myDropDownListPageSize.ID = "DropDownListPageSize"
         myDropDownListPageSize.AutoPostBack = True
-        ' PageSize must be one of these values, because Grid_DataBound selects the entry whose
-        ' value matches PageSize.
+        ' Grid_DataBound selects the entry whose value matches PageSize, adding it when it is none of these.
         myDropDownListPageSize.Items.Add("5")
         myDropDownListPageSize.Items.Add("10")
         myDropDownListPageSize.Items.Add("15")
@@ -198,6 +197,7 @@ Public Class Grid
                 currentPageLabel.Text = "Page " & pg.ToString() & " of " & Me.PageCount.ToString()
             End If
 
+            If myDropDownListPageSize.Items.FindByValue(Me.PageSize.ToString()) Is Nothing Then myDropDownListPageSize.Items.Add(Me.PageSize.ToString())
             myDropDownListPageSize.SelectedValue = Me.PageSize.ToString()
 
 

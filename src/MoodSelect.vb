@@ -84,7 +84,7 @@ Public Class MoodSelect
         ' Redirect back to the current page... this refreshes the website so it
         ' will read the PreRender code and set the current page's Mood from
         ' the Mood cookie before the page level code is executed
-        HttpContext.Current.Response.Redirect(HttpContext.Current.Request.ServerVariables("Url"))
+        HttpContext.Current.Response.Redirect(HttpContext.Current.Request.RawUrl)
     End Sub
 
     Private Sub MoodSelect_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

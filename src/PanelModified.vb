@@ -29,14 +29,14 @@ Public Class PanelModified
     End Property
     Private Sub ButtonClicked(ByVal sender As Object, ByVal e As System.EventArgs)
         'User  has seen pnl 
-        HttpContext.Current.Session("PanelClose") = HttpContext.Current.Request.ServerVariables("Url") + "_On"
+        HttpContext.Current.Session("PanelClose" + HttpContext.Current.Request.ServerVariables("Url")) = HttpContext.Current.Request.ServerVariables("Url") + "_On"
         'Redirect back to the same page
-        HttpContext.Current.Response.Redirect(HttpContext.Current.Request.ServerVariables("Url"))
+        HttpContext.Current.Response.Redirect(HttpContext.Current.Request.RawUrl)
     End Sub
 
     Private Sub PanelModified_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         'Hide the panel if it was closed on this page in the session
-        If HttpContext.Current.Session("PanelClose") = HttpContext.Current.Request.ServerVariables("Url") + "_On" Then
+        If HttpContext.Current.Session("PanelClose" + HttpContext.Current.Request.ServerVariables("Url")) = HttpContext.Current.Request.ServerVariables("Url") + "_On" Then
             Me.Visible = False
         Else
             Me.Visible = True

@@ -309,6 +309,7 @@ Public Class PopupContactUs
         Dim tblType As System.Web.UI.WebControls.RadioButtonList = DirectCast(Me.FindControl("rbl_Type"), System.Web.UI.WebControls.RadioButtonList)
         Dim txt As System.Web.UI.WebControls.TextBox = DirectCast(Me.FindControl("txtComments"), System.Web.UI.WebControls.TextBox)
         Dim lbl As System.Web.UI.WebControls.Label = DirectCast(Me.FindControl("lblConfirm"), System.Web.UI.WebControls.Label)
+        If Not Page.IsValid Then Exit Sub
 
         ' The sender address is whatever the visitor typed in txtFrom. MailTo and EmailSubject
         ' must be set on the control, since calling ToString on Nothing throws here, outside the
@@ -333,6 +334,8 @@ Public Class PopupContactUs
         Catch ex As Exception
             lbl.Text = ErrorMessage
         End Try
+        mail.Dispose()
+        smtp.Dispose()
     End Sub
 
 End Class

@@ -145,9 +145,9 @@ Public Class PopupLogin
     End Sub
 
     Protected Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' The Url server variable holds the path without its query string, so the reload drops any
-        ' query and all posted form state. Redirect ends the current response.
-        HttpContext.Current.Response.Redirect(HttpContext.Current.Request.ServerVariables("Url"))
+        ' RawUrl keeps the query string, while the reload drops all posted form state. Redirect
+        ' ends the current response.
+        HttpContext.Current.Response.Redirect(HttpContext.Current.Request.RawUrl)
     End Sub
 
 #End Region

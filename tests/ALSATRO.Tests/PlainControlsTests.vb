@@ -20,6 +20,10 @@ Public Class PlainControlsTests
         b.Post({"CloseButton", "Hide"})
         Assert.DoesNotContain("<div id=""Notice"">", b.Html)
         Assert.DoesNotContain("<div id=""Notice"">", b.Open("Default.aspx"))
+        b.Open("Login.aspx")
+        b.Post({"CloseButton", "Hide"})
+        Assert.DoesNotContain("<div id=""Notice"">", b.Html)
+        Assert.DoesNotContain("<div id=""Notice"">", b.Open("Default.aspx"))
         Assert.Contains("<div id=""Notice"">", New Browser().Open("Default.aspx"))
     End Sub
 
@@ -63,6 +67,8 @@ Public Class PlainControlsTests
         Assert.Contains("File type is image/png, but only Word, PDF, RTF, Text and Excel files are acceptable.", Upload("UploadDocument", id & "-doc.png", "image/png", 50))
         Assert.Contains("Maximum Size Exceeded.<br />File size is 2000 bytes, but the largest file allowed is 1000", Upload("UploadSized", id & "-big.bin", "application/octet-stream", 2000))
         Assert.Contains("Minimum Size Exceeded.<br />File size is 5 bytes, but the smallest file allowed is 10", Upload("UploadSized", id & "-tiny.bin", "application/octet-stream", 5))
+        Assert.Contains("File name is " & id & "-img.aspx, but only GIF or JPEG files are acceptable.", Upload("UploadImage", id & "-img.aspx", "image/gif", 50))
+        Assert.Contains("File name is " & id & "-doc.aspx, but only Word, PDF, RTF, Text and Excel files are acceptable.", Upload("UploadDocument", id & "-doc.aspx", "text/plain", 50))
         Assert.Empty(IO.Directory.GetFiles(folder, id & "-*.*").Where(Function(f) Not f.EndsWith("-doc.txt")))
 
         Assert.Contains(">File saved.<", Upload("UploadAny", id & "-any.png", "image/png", 50))
