@@ -335,19 +335,19 @@ Public Class Tabs
         ' Post it to the ModifyTheme
         If Face <> Nothing Then
             Select Case Face
-                Case MyFace.opera
+                Case MyFace.Opera
                     CssClass = "ajax__tab_opera-theme"
                 Case MyFace.YUI
                     CssClass = "ajax__tab_yuitabview-theme"
-                Case MyFace.xp
+                Case MyFace.XP
                     CssClass = "ajax__tab_xp-theme"
                 Case MyFace.Tech
                     CssClass = "ajax__tab_technorati-theme"
-                Case MyFace.msn
+                Case MyFace.MSN
                     CssClass = "ajax__tab_msngallery-theme"
-                Case MyFace.ie
+                Case MyFace.IE
                     CssClass = "ajax__tab_ie-theme"
-                Case MyFace.jquery
+                Case MyFace.JQuery
                     CssClass = "ajax__tab_jquery-theme"
             End Select
 

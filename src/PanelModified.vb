@@ -53,16 +53,16 @@ Public Class PanelModified
         Else
             b.Text = "Close"
         End If
-        ' 0 (the default) gives left, 1 gives center and 2 gives right.
-        If CloseButtonAlign <> 0 Then
+        ' Left is the default.
+        If CloseButtonAlign <> CloseAlign.Left Then
             Select Case CloseButtonAlign
-                Case 0
+                Case CloseAlign.Left
                     Me.Controls.Add(New LiteralControl("<div class='none' align='left'>"))
 
-                Case 1
+                Case CloseAlign.Center
                     Me.Controls.Add(New LiteralControl("<div class='none' align='center'>"))
 
-                Case 2
+                Case CloseAlign.Right
                     Me.Controls.Add(New LiteralControl("<div class='none' align='right'>"))
 
             End Select

@@ -3,7 +3,7 @@ Imports System
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports AjaxControlToolKit
+Imports AjaxControlToolkit
 Imports System.Net.Mail
 
 <Assembly: TagPrefix("ALSATRO", "ALSATRO")> 
