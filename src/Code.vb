@@ -211,8 +211,6 @@ Public Class SliderPager
 
     Protected Sub txtSlide_Changed(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        Dim tbox As TextBox = TryCast(sender, TextBox)
-
         Dim top As GridViewRow = TopPagerRow
 
         ' there will be a single Cell - containing the PagerTemplate HTML
@@ -449,9 +447,7 @@ Public Class TreeViewDataBound
 
     Private Sub TreeViewDataBound_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim SourceID As String = SqlSourceID
-
-        Dim cn As New SqlConnection(SourceID)
+        Dim cn As New SqlConnection(SqlSourceID)
         Dim ds As New DataSet()
         Dim daProcedures As New SqlDataAdapter(SqlStatementPrimaryNode, cn)
         Dim daParameters As New SqlDataAdapter(SqlStatementSecondaryNode, cn)

@@ -34,7 +34,7 @@ Public Class Grid
     ''' are left unchanged.
     ''' </summary>
     Protected Overrides Sub OnRowDataBound(ByVal e As GridViewRowEventArgs)
-        If Not [String].IsNullOrEmpty(ConfirmDeleteText) Then
+        If Not String.IsNullOrEmpty(ConfirmDeleteText) Then
             Dim deleteButton As LinkButton = FindDeleteButton(e.Row)
 
             If deleteButton IsNot Nothing Then

@@ -59,11 +59,10 @@ Public Class GridSearchBox
 
     Private Sub GridSearchBox_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Click
         Dim searchstring As String = Trim(SourceCriteria.Text)
-        If Len(Trim(searchstring)) > 0 Then
+        If Len(searchstring) > 0 Then
             Dim sqlQuery As String
             ' SqlSourceID is used as the connection string itself.
-            Dim sqlConn = SqlSourceID.ToString
-            Dim objConn As New SqlConnection(sqlConn)
+            Dim objConn As New SqlConnection(SqlSourceID)
             sqlQuery = "SELECT * FROM " + TableName + " WHERE " + SearchField + " LIKE @SearchText ORDER BY " + SearchField + ";"
             Dim objCmd As New SqlCommand(sqlQuery, objConn)
             ' The % wrappers match the text anywhere in the field, so "ann" matches "Joanne".

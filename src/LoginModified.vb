@@ -47,7 +47,7 @@ Public Class LoginModified
 
     Private Sub LoginModified_LoggedIn(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LoggedIn
         Dim verified As String = Trim(Membership.GetUser(UserName).Comment)
-        Dim lastpass As DateTime = Trim(Membership.GetUser(UserName).LastPasswordChangedDate)
+        Dim lastpass As DateTime = Membership.GetUser(UserName).LastPasswordChangedDate
         If ForceLoginChange Then
             ' A password change is forced only when the membership Comment, trimmed, is exactly
             ' "1".

@@ -136,7 +136,7 @@ Public Class PopupContactUs
         EmailPanel.Controls.Add(New LiteralControl("<tr><td colspan='2'>"))
         Dim HeaderLabel As New Label
         If Not HeaderText = "" Then
-            HeaderLabel.Text = "<h4>" & HeaderText.ToString() & "</h4>"
+            HeaderLabel.Text = "<h4>" & HeaderText & "</h4>"
         Else
             HeaderLabel.Text = "<h4>Contact Us</h4>"
         End If
@@ -314,12 +314,12 @@ Public Class PopupContactUs
         ' The sender address is whatever the visitor typed in txtFrom. MailTo and EmailSubject
         ' must be set on the control, since calling ToString on Nothing throws here, outside the
         ' Try.
-        Dim mail As New MailMessage(tbl.Text.ToString(), MailTo.ToString())
+        Dim mail As New MailMessage(tbl.Text, MailTo.ToString())
         mail.Subject = EmailSubject.ToString()
 
         ' Each piece of visitor text is HTML-encoded because the body is sent as HTML, so a
         ' comment containing tags arrives as plain text.
-        mail.Body = "<h5>New " & HttpUtility.HtmlEncode(tblType.SelectedItem.ToString()) & " From " & HttpUtility.HtmlEncode(tblName.Text.ToString()) & "</h5><h5>" & HttpUtility.HtmlEncode(txt.Text.ToString()) & "</h5>"
+        mail.Body = "<h5>New " & HttpUtility.HtmlEncode(tblType.SelectedItem.ToString()) & " From " & HttpUtility.HtmlEncode(tblName.Text) & "</h5><h5>" & HttpUtility.HtmlEncode(txt.Text) & "</h5>"
         mail.IsBodyHtml = True
 
         ' With no arguments the client takes its host and port from the mailSettings section of
