@@ -155,11 +155,11 @@ Public Class SliderPager
         userCell.Controls.Add(New LiteralControl("</td><td>"))
 
         'Label used to show data about the number of pages available.
-        Dim pieces As New Label()
-        pieces.ID = "lblPage"
+        Dim pageLabel As New Label()
+        pageLabel.ID = "lblPage"
 
-        pieces.Text = "<i>Page " & (Me.PageIndex + 1) & " of " & Me.PageCount & "</i>"
-        userCell.Controls.Add(pieces)
+        pageLabel.Text = "<i>Page " & (Me.PageIndex + 1) & " of " & Me.PageCount & "</i>"
+        userCell.Controls.Add(pageLabel)
 
 
         userCell.Controls.Add(New LiteralControl("</td><td>"))

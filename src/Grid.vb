@@ -134,9 +134,9 @@ Public Class Grid
         myLabelSpacer6.Text = "&nbsp;&nbsp;"
         myTableCell.Controls.Add(myLabelSpacer6)
 
-        Dim myLabelSpacer7 As New Label
-        myLabelSpacer7.Text = "Results per page: &nbsp;&nbsp;"
-        myTableCell.Controls.Add(myLabelSpacer7)
+        Dim myResultsPerPageLabel As New Label
+        myResultsPerPageLabel.Text = "Results per page: &nbsp;&nbsp;"
+        myTableCell.Controls.Add(myResultsPerPageLabel)
 
 
         Dim myDropDownListPageSize As New DropDownList

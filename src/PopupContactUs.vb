@@ -304,22 +304,22 @@ Public Class PopupContactUs
     Private Sub Email_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         ' FindControl on Me reaches into EmailPanel because a Panel is not a naming container.
         ' Moving these fields into a naming container would make these lookups return Nothing.
-        Dim tbl As System.Web.UI.WebControls.TextBox = DirectCast(Me.FindControl("txtFrom"), System.Web.UI.WebControls.TextBox)
-        Dim tblName As System.Web.UI.WebControls.TextBox = DirectCast(Me.FindControl("txtName"), System.Web.UI.WebControls.TextBox)
-        Dim tblType As System.Web.UI.WebControls.RadioButtonList = DirectCast(Me.FindControl("rbl_Type"), System.Web.UI.WebControls.RadioButtonList)
-        Dim txt As System.Web.UI.WebControls.TextBox = DirectCast(Me.FindControl("txtComments"), System.Web.UI.WebControls.TextBox)
-        Dim lbl As System.Web.UI.WebControls.Label = DirectCast(Me.FindControl("lblConfirm"), System.Web.UI.WebControls.Label)
+        Dim txtFrom As System.Web.UI.WebControls.TextBox = DirectCast(Me.FindControl("txtFrom"), System.Web.UI.WebControls.TextBox)
+        Dim txtName As System.Web.UI.WebControls.TextBox = DirectCast(Me.FindControl("txtName"), System.Web.UI.WebControls.TextBox)
+        Dim rblType As System.Web.UI.WebControls.RadioButtonList = DirectCast(Me.FindControl("rbl_Type"), System.Web.UI.WebControls.RadioButtonList)
+        Dim txtComments As System.Web.UI.WebControls.TextBox = DirectCast(Me.FindControl("txtComments"), System.Web.UI.WebControls.TextBox)
+        Dim lblConfirm As System.Web.UI.WebControls.Label = DirectCast(Me.FindControl("lblConfirm"), System.Web.UI.WebControls.Label)
         If Not Page.IsValid Then Exit Sub
 
         ' The sender address is whatever the visitor typed in txtFrom. MailTo and EmailSubject
         ' must be set on the control, since calling ToString on Nothing throws here, outside the
         ' Try.
-        Dim mail As New MailMessage(tbl.Text, MailTo.ToString())
+        Dim mail As New MailMessage(txtFrom.Text, MailTo.ToString())
         mail.Subject = EmailSubject.ToString()
 
         ' Each piece of visitor text is HTML-encoded because the body is sent as HTML, so a
         ' comment containing tags arrives as plain text.
-        mail.Body = "<h5>New " & HttpUtility.HtmlEncode(tblType.SelectedItem.ToString()) & " From " & HttpUtility.HtmlEncode(tblName.Text) & "</h5><h5>" & HttpUtility.HtmlEncode(txt.Text) & "</h5>"
+        mail.Body = "<h5>New " & HttpUtility.HtmlEncode(rblType.SelectedItem.ToString()) & " From " & HttpUtility.HtmlEncode(txtName.Text) & "</h5><h5>" & HttpUtility.HtmlEncode(txtComments.Text) & "</h5>"
         mail.IsBodyHtml = True
 
         ' With no arguments the client takes its host and port from the mailSettings section of
@@ -330,9 +330,9 @@ Public Class PopupContactUs
             ' The success text is written straight into the response stream, not into lblConfirm.
             HttpContext.Current.Response.Write(SuccessMessage)
         Catch ex As SmtpException
-            lbl.Text = "There has been an SMTP Exception Error. Please Try again Later."
+            lblConfirm.Text = "There has been an SMTP Exception Error. Please Try again Later."
         Catch ex As Exception
-            lbl.Text = ErrorMessage
+            lblConfirm.Text = ErrorMessage
         End Try
         mail.Dispose()
         smtp.Dispose()
